@@ -148,12 +148,12 @@ Public Class ColorPanel
         End Get
         Set(ByVal value As Boolean)
             _DropShadow = value
-            Refresh()
             If value = True Then
                 _Pads = 5
             Else
                 _Pads = 0
             End If
+            Refresh()
             If DesignMode Then
                 Refresh()
             End If
