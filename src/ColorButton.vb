@@ -35,6 +35,9 @@ Public Class ColorButton
         ' full glow or unglow takes about 250 ms.
         GlowTimer.Interval = _GlowSpeed
         UnGlowTimer.Interval = _GlowSpeed
+        ' Both timers raise Elapsed on the UI thread, which reads GlowInt and owns Invalidate.
+        GlowTimer.SynchronizingObject = Me
+        UnGlowTimer.SynchronizingObject = Me
     End Sub
 
 #Region "Properties"
@@ -355,6 +358,7 @@ Public Class ColorButton
                     ' on the plain fill only shows where the gradient is translucent.
                     RoundRECT(e.Graphics, _MainPen, 5, 5, Width - 10, Height - 10, _RoundRadius, _fillrounded, _Gradient)
                 End If
+                Dim glowBrush As New SolidBrush(_TextGlowColor)
                 If Toggled = True Then
                     Dim squarepen As New Pen(New SolidBrush(Color.FromArgb(255, Color.Black)))
                     ' Toggle indicator: a 5x5 white dot, 10 to 15 px in from the right edge and 8
@@ -362,7 +366,7 @@ Public Class ColorButton
                     .FillEllipse(Brushes.White, Width - 15, 8, 5, 5)
                     squarepen.Dispose()
                     If _TextGlowType = GlowTypes.GlowOnMouseEnter Then
-                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, New SolidBrush(_TextGlowColor), 3)
+                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, glowBrush, 3)
                     End If
                 End If
 
@@ -370,9 +374,9 @@ Public Class ColorButton
                     Case GlowTypes.GlowOnMouseEnter
                         ' GlowInt (0 to 5) sets the number of text glow passes, so the caption
                         ' glow ramps up together with the border glow.
-                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, New SolidBrush(_TextGlowColor), GlowInt)
+                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, glowBrush, GlowInt)
                     Case GlowTypes.AlwaysGlow
-                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, New SolidBrush(_TextGlowColor), _TextGlowIntensity)
+                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, glowBrush, _TextGlowIntensity)
                     Case GlowTypes.None
                         Dim s As New StringFormat()
                         s.Alignment = StringAlignment.Center
@@ -383,6 +387,7 @@ Public Class ColorButton
 
                         .DrawString(GlowText, Font, _ForeGroundbrush, tr, s)
                 End Select
+                glowBrush.Dispose()
 
                 ' No fill is passed, so only the outline is stroked.
                 RoundRECT(e.Graphics, _BorderPen, 5, 5, Width - 10, Height - 10, _RoundRadius)
@@ -454,6 +459,7 @@ Public Class ColorButton
         If FILL Then
             Dim MyBrush As New SolidBrush(p.Color)
             g.FillPath(MyBrush, r)
+            MyBrush.Dispose()
         End If
 
         If Grad Then
@@ -464,6 +470,7 @@ Public Class ColorButton
             Dim mRect As New RectangleF(0, 0, Me.Width, Me.Height + _GradientStrength)
             Dim GradientBrush As New LinearGradientBrush(mRect, Color.FromArgb(_ThemeOpacity, _ThemeColor), Color.FromArgb(_ThemeOpacity, _GradientColor), _GradientDirection)
             g.FillPath(GradientBrush, r)
+            GradientBrush.Dispose()
         End If
 
         r.Dispose()
@@ -503,6 +510,7 @@ Public Class ColorButton
 
     Private Sub ColorButton_ForeColorChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ForeColorChanged
         ' Painting uses the cached brush, so it must be replaced whenever ForeColor changes.
+        _ForeGroundbrush.Dispose()
         _ForeGroundbrush = New SolidBrush(Me.ForeColor)
         Invalidate()
     End Sub

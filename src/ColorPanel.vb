@@ -217,7 +217,8 @@ Public Class ColorPanel
             Return _Dropshadowintensity
         End Get
         Set(ByVal value As Integer)
-            _Dropshadowintensity = value
+            ' Capped at 185, so the strongest ring's alpha, 70 plus this, stays within 255.
+            _Dropshadowintensity = Math.Min(value, 185)
             Refresh()
             If DesignMode Then
                 Refresh()
@@ -385,7 +386,7 @@ Public Class ColorPanel
         gr.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         ' The border uses the fill opacity as its alpha, so a translucent fill also makes the
         ' border translucent.
-        Dim borderpen As New Pen(New SolidBrush(Color.FromArgb(_ThemeOpacity, _BorderColor)), _bordersize)
+        Dim borderpen As New Pen(Color.FromArgb(_ThemeOpacity, _BorderColor), _bordersize)
         If _DropShadow = True Then
             DropShadowplace(gr)
         End If
@@ -410,22 +411,24 @@ Public Class ColorPanel
         Dim c As Integer = CInt(_RoundRadius / 2)
         If _EmboseType <> EmboseTypes.None Then
 
-            Dim emboserpen As New Pen(New SolidBrush(Color.FromArgb(_EmboseOpacity, _EmboseColor)), 1)
+            Dim emboserpen As New Pen(Color.FromArgb(_EmboseOpacity, _EmboseColor), 1)
             ' The emboss is inset one pixel and two pixels narrower, so it runs just inside the
             ' border. Example: Width 180 gives x=6 and width 167, ending at 173, one pixel inside
             ' the edge at 174.
             emboser(gr, emboserpen, _Pads + 1, _Pads + 1, Width - _Pads - 3 - _Pads, Height - _Pads - 3 - _Pads, _RoundRadius, False, False)
+            emboserpen.Dispose()
 
         End If
         AddSplitter(gr)
+        borderpen.Dispose()
     End Sub
 
     Private Function DropShadowplace(ByVal Maingr As Graphics) As Object
         ' The shadow is five rings of fading alpha (70, 50, 30, 10, 5, each plus
         ' DropShadowIntensity), drawn before the body so the body covers their inner part. Top
         ' shifts each ring up-left by 1 to 5 pixels, and Bottom shifts it down-right. All grows
-        ' each ring by 1 pixel on every side. An intensity above 185 pushes the first alpha past
-        ' 255, and Color.FromArgb throws.
+        ' each ring by 1 pixel on every side. The setter caps the intensity at 185, so the first
+        ' alpha stays within 255.
         Select Case _dropshadowpos
             Case DropShadowPositions.Top
                 RoundrShadow(Maingr, _mainPen, _Pads - 1, _Pads - 1, Width - _Pads - 1 - _Pads, Height - _Pads - 1 - _Pads, _RoundRadius, False, True, 70 + _Dropshadowintensity)
@@ -453,24 +456,26 @@ Public Class ColorPanel
         ' SplitterV sets the vertical position of a horizontal groove: a dark line with a faint
         ' light line one pixel below. Zero or less draws nothing.
         If _splitterV > 0 Then
-            Dim blck As New Pen(New SolidBrush(Color.FromArgb(50, Color.Black)), 1)
-            Dim wht As New Pen(New SolidBrush(Color.FromArgb(30, Color.White)), 1)
+            Dim blck As New Pen(Color.FromArgb(50, Color.Black), 1)
+            Dim wht As New Pen(Color.FromArgb(30, Color.White), 1)
             Dim splitDS As Integer = 1
             ' With the full emboss outline, the groove is pulled in one more pixel at each end so
             ' it stops short of the outline.
             If _EmboseType = EmboseTypes.All Then : splitDS = 2 : End If
             maingr.DrawLine(blck, New Point(_Pads + splitDS, _Pads + _splitterV), New Point(Width - _Pads - splitDS - 1, _Pads + _splitterV))
             maingr.DrawLine(wht, New Point(_Pads + splitDS, _Pads + _splitterV + 1), New Point(Width - _Pads - splitDS - 1, _Pads + _splitterV + 1))
+            blck.Dispose() : wht.Dispose()
         End If
         ' SplitterH sets the horizontal position of a vertical groove, with the light line one
         ' pixel to the right.
         If _splitterH > 0 Then
             Dim splitDS As Integer = 2
             If _EmboseType = EmboseTypes.All Then : splitDS = 3 : End If
-            Dim blck As New Pen(New SolidBrush(Color.FromArgb(50, Color.Black)), 1)
-            Dim wht As New Pen(New SolidBrush(Color.FromArgb(30, Color.White)), 1)
+            Dim blck As New Pen(Color.FromArgb(50, Color.Black), 1)
+            Dim wht As New Pen(Color.FromArgb(30, Color.White), 1)
             maingr.DrawLine(blck, New Point(_Pads + _splitterH, _Pads + splitDS), New Point(_Pads + _splitterH, Height - _Pads - splitDS + 1))
             maingr.DrawLine(wht, New Point(_Pads + 1 + _splitterH, _Pads + splitDS), New Point(_Pads + 1 + _splitterH, Height - _Pads - splitDS + 2))
+            blck.Dispose() : wht.Dispose()
         End If
 
     End Sub
@@ -504,16 +509,18 @@ Public Class ColorPanel
         If FILL = True Then
             Dim brsh As New SolidBrush(p.Color)
             g.FillPath(brsh, gp)
+            brsh.Dispose()
         End If
         If Grad = True Then
             ' The gradient rectangle starts at (0,0) and extends GradientStrength pixels below the
             ' box, so the end colour is only reached past the bottom. Example: Height 136 and
             ' strength 50 give a 175-pixel ramp, and the box bottom at y=130 sits about 74% of the
-            ' way to GradientColor. A zero-width rectangle makes the brush constructor throw,
-            ' which happens at a control width of 11 with the shadow on.
-            Dim R As New RectangleF(0, 0, width, height + _GradientStrength)
+            ' way to GradientColor. The ramp is vertical, so its width only has to be nonzero for
+            ' the brush constructor: a box width of 0 (control width 11 with the shadow on) uses 1.
+            Dim R As New RectangleF(0, 0, Math.Max(width, 1), height + _GradientStrength)
             Dim LGBRUSH As New Drawing2D.LinearGradientBrush(R, Color.FromArgb(_ThemeOpacity, _ThemeColor), Color.FromArgb(_ThemeOpacity, _GradientColor), Drawing2D.LinearGradientMode.Vertical)
             g.FillPath(LGBRUSH, gp)
+            LGBRUSH.Dispose()
         End If
         gp.Dispose()
         Return Nothing
@@ -524,7 +531,7 @@ Public Class ColorPanel
         Dim gp As System.Drawing.Drawing2D.GraphicsPath = New System.Drawing.Drawing2D.GraphicsPath()
         ' The pen passed in is replaced. Each ring's colour comes only from DropShadowColor and
         ' the SHAWDOW alpha.
-        p = New Pen(New SolidBrush(Color.FromArgb(SHAWDOW, _dropshadowcolor)))
+        p = New Pen(Color.FromArgb(SHAWDOW, _dropshadowcolor))
         If radius = 0 Then
             g.DrawRectangle(p, x, y, width, height)
             gp.AddRectangle(New Rectangle(x, y, width, height))
@@ -545,13 +552,16 @@ Public Class ColorPanel
         If FILL = True Then
             Dim brsh As New SolidBrush(p.Color)
             g.FillPath(brsh, gp)
+            brsh.Dispose()
         End If
         If Grad = True Then
-            Dim R As New RectangleF(0, 0, width, height + _GradientStrength)
+            Dim R As New RectangleF(0, 0, Math.Max(width, 1), height + _GradientStrength)
             Dim LGBRUSH As New Drawing2D.LinearGradientBrush(R, Color.FromArgb(SHAWDOW, _dropshadowcolor), Color.FromArgb(SHAWDOW, _dropshadowcolor), Drawing2D.LinearGradientMode.Vertical)
             g.FillPath(LGBRUSH, gp)
+            LGBRUSH.Dispose()
         End If
         gp.Dispose()
+        p.Dispose()
         Return Nothing
     End Function
 

@@ -45,7 +45,12 @@ Public Class ColorButtonTests
     Public Sub HoverGlowsUpAndLeaveFadesBack()
         Dim b As ColorButton = GlowButton()
         b.GlowAnimationSpeed = 10
-        Using OnWhiteForm(b)
+        ' Each glow step repaints from the thread that owns the window, never from a timer's thread.
+        Dim ui As Threading.Thread = Threading.Thread.CurrentThread
+        Dim offThread As Boolean = False
+        AddHandler b.Invalidated, Sub() offThread = offThread OrElse Threading.Thread.CurrentThread IsNot ui
+        Using f As Form = OnWhiteForm(b)
+            f.Show()
             Dim bmp As Bitmap = Snapshot(b)
             Assert.False(RingShows(bmp) OrElse CaptionGlows(bmp))
 
@@ -54,6 +59,7 @@ Public Class ColorButtonTests
 
             Raise(b, "OnMouseLeave", EventArgs.Empty)
             Assert.True(Within5s(Function() Not RingShows(Snapshot(b)) AndAlso Not CaptionGlows(Snapshot(b))))
+            Assert.False(offThread)
         End Using
     End Sub
 

@@ -47,11 +47,12 @@ Module Painted
         Return n
     End Function
 
-    ''' <summary>Waits up to five seconds for a condition that a timer makes true.</summary>
+    ''' <summary>Waits up to five seconds, handling window messages, for a condition that a timer makes true.</summary>
     Function Within5s(condition As Func(Of Boolean)) As Boolean
         Dim until As Date = Date.Now.AddSeconds(5)
         Do Until condition()
             If Date.Now > until Then Return False
+            Application.DoEvents()
             Threading.Thread.Sleep(20)
         Loop
         Return True
