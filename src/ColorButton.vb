@@ -515,7 +515,7 @@ Public Class ColorButton
         Invalidate()
     End Sub
 
-    Private Sub GlowThemeButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub ColorButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         ' The toggle flips on press, not on release, and before mDownOp is set.
         If _ToggleState = ToggleState.ToggleOnMouseClick Then
             If Toggled = True Then
@@ -548,7 +548,7 @@ Public Class ColorButton
         UnGlowTimer.Start()
     End Sub
 
-    Private Sub GlowThemeButton_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
+    Private Sub ColorButton_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         mDownOp = False
         Invalidate()
     End Sub

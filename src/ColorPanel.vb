@@ -611,7 +611,7 @@ Public Class ColorPanel
     End Function
 
 
-    Private Sub zPanel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+    Private Sub ColorPanel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         ' DragMainForm takes precedence over Moveable. The message goes to the form's handle, so
         ' the whole window moves. This needs the panel to sit on a Form, because FindForm returns
         ' Nothing otherwise.
@@ -640,7 +640,7 @@ Public Class ColorPanel
         End If
     End Sub
 
-    Private Sub zPanel_PaddingChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PaddingChanged
+    Private Sub ColorPanel_PaddingChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PaddingChanged
         Refresh()
     End Sub
 
@@ -648,7 +648,7 @@ Public Class ColorPanel
     ''' The shape depends on Width and Height, so the whole panel is repainted, not only the newly
     ''' exposed strip.
     ''' </summary>
-    Private Sub zPanel_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub ColorPanel_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         Refresh()
     End Sub
 
