@@ -77,9 +77,9 @@ Public Class ColorButton
     ''' Pen width of each glow ring. The rings are 1 px apart, so widths above 1 overlap their
     ''' neighbours.
     ''' </summary>
-    Dim _bordersize As Integer = 1
+    Dim _GlowRingWidth As Integer = 1
     Private _Autosize As Boolean = False
-    Private _Text As String
+    Private _GlowText As String
     ''' <summary>
     ''' Cached pens and brush used by painting. Each is rebuilt only where its source property is
     ''' set, so a new property that feeds them must rebuild them too.
@@ -91,7 +91,7 @@ Public Class ColorButton
     Private WithEvents GlowTimer As New System.Timers.Timer
     Friend WithEvents Button1 As System.Windows.Forms.Button
     Private WithEvents UnGlowTimer As New System.Timers.Timer
-    Private mDownOp As Boolean = False
+    Private _Pressed As Boolean = False
     Private GlowInt As Integer = 0
 
     ''' <summary>
@@ -161,10 +161,10 @@ Public Class ColorButton
 
     Public Property GlowText() As String
         Get
-            Return _Text
+            Return _GlowText
         End Get
         Set(ByVal value As String)
-            _Text = value
+            _GlowText = value
             If Me.DesignMode Then Invalidate()
         End Set
     End Property
@@ -324,15 +324,15 @@ Public Class ColorButton
             If Not Me.Enabled Then 'If our control is disabled (button.enable=false)
 
                 ' A disabled button shows a face at alpha 50 with no gradient and no glow.
-                Dim v As New Pen(New SolidBrush(Color.FromArgb(50, _MainPen.Color)))
-                RoundRECT(e.Graphics, v, 5, 5, Width - 10, Height - 10, _RoundRadius, _fillrounded, False)
+                Dim disabledPen As New Pen(New SolidBrush(Color.FromArgb(50, _MainPen.Color)))
+                RoundRECT(e.Graphics, disabledPen, 5, 5, Width - 10, Height - 10, _RoundRadius, _fillrounded, False)
                 Dim s As New StringFormat()
                 s.Alignment = StringAlignment.Center
                 s.LineAlignment = StringAlignment.Center
                 Dim tr As New Rectangle(5, 5, Width - 10, Height - 10)
-                e.Graphics.DrawString(_Text, Font, _ForeGroundbrush, tr, s)
+                e.Graphics.DrawString(_GlowText, Font, _ForeGroundbrush, tr, s)
                 e.Graphics.DrawString(GlowText, Font, _ForeGroundbrush, tr, s)
-                v.Dispose()
+                disabledPen.Dispose()
             Else
 
                 If _BorderGlowType = GlowTypes.GlowOnMouseEnter Then
@@ -345,13 +345,13 @@ Public Class ColorButton
 
                 ' While pressed, a gradient button falls back to a flat fill in the theme colour.
                 ' A plain button drops to alpha 150.
-                If mDownOp = True Then
+                If _Pressed = True Then
                     If _Gradient = True Then
                         RoundRECT(e.Graphics, _MainPen, 5, 5, Width - 10, Height - 10, _RoundRadius, _fillrounded)
                     Else
-                        Dim mDown As New Pen(New SolidBrush(Color.FromArgb(150, _MainPen.Color)))
-                        RoundRECT(e.Graphics, mDown, 5, 5, Width - 10, Height - 10, _RoundRadius, _fillrounded)
-                        mDown.Dispose()
+                        Dim pressedPen As New Pen(New SolidBrush(Color.FromArgb(150, _MainPen.Color)))
+                        RoundRECT(e.Graphics, pressedPen, 5, 5, Width - 10, Height - 10, _RoundRadius, _fillrounded)
+                        pressedPen.Dispose()
                     End If
                 Else
                     ' The fill is drawn first and the gradient painted over it, so with gradient
@@ -366,7 +366,7 @@ Public Class ColorButton
                     .FillEllipse(Brushes.White, Width - 15, 8, 5, 5)
                     squarepen.Dispose()
                     If _TextGlowType = GlowTypes.GlowOnMouseEnter Then
-                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, glowBrush, 3)
+                        DrawGlowText(_GlowText, e.Graphics, _ForeGroundbrush, glowBrush, 3)
                     End If
                 End If
 
@@ -374,16 +374,16 @@ Public Class ColorButton
                     Case GlowTypes.GlowOnMouseEnter
                         ' GlowInt (0 to 5) sets the number of text glow passes, so the caption
                         ' glow ramps up together with the border glow.
-                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, glowBrush, GlowInt)
+                        DrawGlowText(_GlowText, e.Graphics, _ForeGroundbrush, glowBrush, GlowInt)
                     Case GlowTypes.AlwaysGlow
-                        DrawGlowText(_Text, e.Graphics, _ForeGroundbrush, glowBrush, _TextGlowIntensity)
+                        DrawGlowText(_GlowText, e.Graphics, _ForeGroundbrush, glowBrush, _TextGlowIntensity)
                     Case GlowTypes.None
                         Dim s As New StringFormat()
                         s.Alignment = StringAlignment.Center
                         s.LineAlignment = StringAlignment.Center
 
                         Dim tr As New Rectangle(5, 5, Width - 10, Height - 10)
-                        .DrawString(_Text, Font, _ForeGroundbrush, tr, s)
+                        .DrawString(_GlowText, Font, _ForeGroundbrush, tr, s)
 
                         .DrawString(GlowText, Font, _ForeGroundbrush, tr, s)
                 End Select
@@ -402,33 +402,33 @@ Public Class ColorButton
     ''' </summary>
     Public Function Glow(ByVal e As Graphics, Optional ByVal always As Boolean = False)
         If always = True Then
-            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _bordersize), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
-            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _bordersize), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
-            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(10 + intensity, _GlowColor)), _bordersize), 2, 2, Me.Width - 4, Me.Height - 4, _RoundRadius, _fillrounded)
-            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(5 + intensity, _GlowColor)), _bordersize), 1, 1, Me.Width - 2, Me.Height - 2, _RoundRadius, _fillrounded)
-            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(1 + intensity, _GlowColor)), _bordersize), 0, 0, Me.Width - 0, Me.Height - 0, _RoundRadius, _fillrounded)
+            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _GlowRingWidth), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
+            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _GlowRingWidth), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
+            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(10 + intensity, _GlowColor)), _GlowRingWidth), 2, 2, Me.Width - 4, Me.Height - 4, _RoundRadius, _fillrounded)
+            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(5 + intensity, _GlowColor)), _GlowRingWidth), 1, 1, Me.Width - 2, Me.Height - 2, _RoundRadius, _fillrounded)
+            RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(1 + intensity, _GlowColor)), _GlowRingWidth), 0, 0, Me.Width - 0, Me.Height - 0, _RoundRadius, _fillrounded)
         Else
             Select Case GlowInt
                 Case 1
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _bordersize), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _GlowRingWidth), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
                 Case 2
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _bordersize), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _bordersize), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _GlowRingWidth), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _GlowRingWidth), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
                 Case 3
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _bordersize), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _bordersize), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(10 + intensity, _GlowColor)), _bordersize), 2, 2, Me.Width - 4, Me.Height - 4, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _GlowRingWidth), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _GlowRingWidth), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(10 + intensity, _GlowColor)), _GlowRingWidth), 2, 2, Me.Width - 4, Me.Height - 4, _RoundRadius, _fillrounded)
                 Case 4
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _bordersize), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _bordersize), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(10 + intensity, _GlowColor)), _bordersize), 2, 2, Me.Width - 4, Me.Height - 4, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(5 + intensity, _GlowColor)), _bordersize), 1, 1, Me.Width - 2, Me.Height - 2, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _GlowRingWidth), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _GlowRingWidth), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(10 + intensity, _GlowColor)), _GlowRingWidth), 2, 2, Me.Width - 4, Me.Height - 4, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(5 + intensity, _GlowColor)), _GlowRingWidth), 1, 1, Me.Width - 2, Me.Height - 2, _RoundRadius, _fillrounded)
                 Case 5
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _bordersize), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _bordersize), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(10 + intensity, _GlowColor)), _bordersize), 2, 2, Me.Width - 4, Me.Height - 4, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(5 + intensity, _GlowColor)), _bordersize), 1, 1, Me.Width - 2, Me.Height - 2, _RoundRadius, _fillrounded)
-                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(1 + intensity, _GlowColor)), _bordersize), 0, 0, Me.Width - 0, Me.Height - 0, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(40 + intensity, _GlowColor)), _GlowRingWidth), 4, 4, Me.Width - 8, Me.Height - 8, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(20 + intensity, _GlowColor)), _GlowRingWidth), 3, 3, Me.Width - 6, Me.Height - 6, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(10 + intensity, _GlowColor)), _GlowRingWidth), 2, 2, Me.Width - 4, Me.Height - 4, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(5 + intensity, _GlowColor)), _GlowRingWidth), 1, 1, Me.Width - 2, Me.Height - 2, _RoundRadius, _fillrounded)
+                    RoundRECT(e, New Pen(New SolidBrush(Color.FromArgb(1 + intensity, _GlowColor)), _GlowRingWidth), 0, 0, Me.Width - 0, Me.Height - 0, _RoundRadius, _fillrounded)
             End Select
         End If
     End Function
@@ -489,15 +489,15 @@ Public Class ColorButton
         Dim tr As New Rectangle(5, 5, Width - 10, Height - 10)
         Dim gr_path As New Drawing2D.GraphicsPath
 
-        ' If AddString throws, the path stays empty and nothing is drawn. _Text starts as Nothing
+        ' If AddString throws, the path stays empty and nothing is drawn. _GlowText starts as Nothing
         ' until GlowText is set.
         Try : gr_path.AddString(iText, Font.FontFamily, Font.Style, Font.Size, tr, s) : Catch ex As Exception : End Try
 
         For i As Integer = 1 To INTENSITY Step +1
-            Dim GZ_penLight As New Pen(Color.FromArgb(30, GlowBrush.Color), i)
-            GZ_penLight.LineJoin = Drawing2D.LineJoin.Round
-            gr.DrawPath(GZ_penLight, gr_path)
-            GZ_penLight.Dispose()
+            Dim glowPen As New Pen(Color.FromArgb(30, GlowBrush.Color), i)
+            glowPen.LineJoin = Drawing2D.LineJoin.Round
+            gr.DrawPath(glowPen, gr_path)
+            glowPen.Dispose()
         Next i
         gr.FillPath(BrushColor, gr_path)
         gr_path.Dispose()
@@ -516,7 +516,7 @@ Public Class ColorButton
     End Sub
 
     Private Sub ColorButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
-        ' The toggle flips on press, not on release, and before mDownOp is set.
+        ' The toggle flips on press, not on release, and before _Pressed is set.
         If _ToggleState = ToggleState.ToggleOnMouseClick Then
             If Toggled = True Then
                 Toggled = False
@@ -525,7 +525,7 @@ Public Class ColorButton
             End If
             Invalidate()
         End If
-        mDownOp = True
+        _Pressed = True
         Invalidate()
     End Sub
 
@@ -549,7 +549,7 @@ Public Class ColorButton
     End Sub
 
     Private Sub ColorButton_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
-        mDownOp = False
+        _Pressed = False
         Invalidate()
     End Sub
 
