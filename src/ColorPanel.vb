@@ -13,8 +13,8 @@ Public Class ColorPanel
 
 #Region "Variables"
     Private _BorderColor As Color = Color.Black
-    Private _ThemeColor As Color = Color.White
-    Private _ThemeOpacity As Byte = 255
+    Private _FillColor As Color = Color.White
+    Private _FillOpacity As Byte = 255
     Private _Gradient As Boolean = False
     Private _GradientStrength As Integer = 50
     Private _GradientColor As Color = Color.Black
@@ -26,7 +26,7 @@ Public Class ColorPanel
     ''' Holds the fill colour at the fill opacity, and Roundr fills with this pen's colour.
     ''' FillColor, FillOpacity and GradientColor rebuild it whenever they are read or set.
     ''' </summary>
-    Private _mainPen As Pen = New Pen(New SolidBrush(Color.FromArgb(_ThemeOpacity, _ThemeColor)))
+    Private _mainPen As Pen = New Pen(New SolidBrush(Color.FromArgb(_FillOpacity, _FillColor)))
     Private _DropShadow As Boolean = True
     Private _dropshadowpos As DropShadowPositions = DropShadowPositions.All
     Private _Dropshadowintensity As Integer = 5
@@ -280,12 +280,12 @@ Public Class ColorPanel
 
     Property GradientColor As Color
         Get
-            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_ThemeOpacity, _ThemeColor)))
+            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_FillOpacity, _FillColor)))
             Return _GradientColor
         End Get
         Set(ByVal value As Color)
             _GradientColor = value
-            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_ThemeOpacity, _ThemeColor)))
+            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_FillOpacity, _FillColor)))
             Refresh()
             If DesignMode Then
                 Refresh()
@@ -295,12 +295,12 @@ Public Class ColorPanel
 
     Property FillColor() As Color
         Get
-            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_ThemeOpacity, _ThemeColor)))
-            Return _ThemeColor
+            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_FillOpacity, _FillColor)))
+            Return _FillColor
         End Get
         Set(ByVal value As Color)
-            _ThemeColor = value
-            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_ThemeOpacity, _ThemeColor)))
+            _FillColor = value
+            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_FillOpacity, _FillColor)))
             Refresh()
             If DesignMode Then
                 Refresh()
@@ -323,13 +323,13 @@ Public Class ColorPanel
 
     Property FillOpacity As Integer
         Get
-            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_ThemeOpacity, _ThemeColor)))
-            Return _ThemeOpacity
+            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_FillOpacity, _FillColor)))
+            Return _FillOpacity
         End Get
         Set(ByVal value As Integer)
             ' Values outside 0 to 255 make CByte throw OverflowException. Nothing clamps them.
-            _ThemeOpacity = CByte(value)
-            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_ThemeOpacity, _ThemeColor)))
+            _FillOpacity = CByte(value)
+            _mainPen = New Pen(New SolidBrush(Color.FromArgb(_FillOpacity, _FillColor)))
             Refresh()
             If DesignMode Then
                 Refresh()
@@ -386,7 +386,7 @@ Public Class ColorPanel
         gr.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         ' The border uses the fill opacity as its alpha, so a translucent fill also makes the
         ' border translucent.
-        Dim borderpen As New Pen(Color.FromArgb(_ThemeOpacity, _BorderColor), _bordersize)
+        Dim borderpen As New Pen(Color.FromArgb(_FillOpacity, _BorderColor), _bordersize)
         If _DropShadow = True Then
             DropShadowplace(gr)
         End If
@@ -458,23 +458,23 @@ Public Class ColorPanel
         If _splitterV > 0 Then
             Dim blck As New Pen(Color.FromArgb(50, Color.Black), 1)
             Dim wht As New Pen(Color.FromArgb(30, Color.White), 1)
-            Dim splitDS As Integer = 1
+            Dim grooveInset As Integer = 1
             ' With the full emboss outline, the groove is pulled in one more pixel at each end so
             ' it stops short of the outline.
-            If _EmboseType = EmboseTypes.All Then : splitDS = 2 : End If
-            maingr.DrawLine(blck, New Point(_Pads + splitDS, _Pads + _splitterV), New Point(Width - _Pads - splitDS - 1, _Pads + _splitterV))
-            maingr.DrawLine(wht, New Point(_Pads + splitDS, _Pads + _splitterV + 1), New Point(Width - _Pads - splitDS - 1, _Pads + _splitterV + 1))
+            If _EmboseType = EmboseTypes.All Then : grooveInset = 2 : End If
+            maingr.DrawLine(blck, New Point(_Pads + grooveInset, _Pads + _splitterV), New Point(Width - _Pads - grooveInset - 1, _Pads + _splitterV))
+            maingr.DrawLine(wht, New Point(_Pads + grooveInset, _Pads + _splitterV + 1), New Point(Width - _Pads - grooveInset - 1, _Pads + _splitterV + 1))
             blck.Dispose() : wht.Dispose()
         End If
         ' SplitterH sets the horizontal position of a vertical groove, with the light line one
         ' pixel to the right.
         If _splitterH > 0 Then
-            Dim splitDS As Integer = 2
-            If _EmboseType = EmboseTypes.All Then : splitDS = 3 : End If
+            Dim grooveInset As Integer = 2
+            If _EmboseType = EmboseTypes.All Then : grooveInset = 3 : End If
             Dim blck As New Pen(Color.FromArgb(50, Color.Black), 1)
             Dim wht As New Pen(Color.FromArgb(30, Color.White), 1)
-            maingr.DrawLine(blck, New Point(_Pads + _splitterH, _Pads + splitDS), New Point(_Pads + _splitterH, Height - _Pads - splitDS + 1))
-            maingr.DrawLine(wht, New Point(_Pads + 1 + _splitterH, _Pads + splitDS), New Point(_Pads + 1 + _splitterH, Height - _Pads - splitDS + 2))
+            maingr.DrawLine(blck, New Point(_Pads + _splitterH, _Pads + grooveInset), New Point(_Pads + _splitterH, Height - _Pads - grooveInset + 1))
+            maingr.DrawLine(wht, New Point(_Pads + 1 + _splitterH, _Pads + grooveInset), New Point(_Pads + 1 + _splitterH, Height - _Pads - grooveInset + 2))
             blck.Dispose() : wht.Dispose()
         End If
 
@@ -518,7 +518,7 @@ Public Class ColorPanel
             ' way to GradientColor. The ramp is vertical, so its width only has to be nonzero for
             ' the brush constructor: a box width of 0 (control width 11 with the shadow on) uses 1.
             Dim R As New RectangleF(0, 0, Math.Max(width, 1), height + _GradientStrength)
-            Dim LGBRUSH As New Drawing2D.LinearGradientBrush(R, Color.FromArgb(_ThemeOpacity, _ThemeColor), Color.FromArgb(_ThemeOpacity, _GradientColor), Drawing2D.LinearGradientMode.Vertical)
+            Dim LGBRUSH As New Drawing2D.LinearGradientBrush(R, Color.FromArgb(_FillOpacity, _FillColor), Color.FromArgb(_FillOpacity, _GradientColor), Drawing2D.LinearGradientMode.Vertical)
             g.FillPath(LGBRUSH, gp)
             LGBRUSH.Dispose()
         End If
@@ -526,12 +526,12 @@ Public Class ColorPanel
         Return Nothing
     End Function
 
-    Private Function RoundrShadow(ByVal g As Graphics, ByVal p As Pen, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal radius As Integer, Optional ByVal FILL As Boolean = False, Optional ByVal Grad As Boolean = False, Optional ByVal SHAWDOW As Integer = 50) As Object
+    Private Function RoundrShadow(ByVal g As Graphics, ByVal p As Pen, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal radius As Integer, Optional ByVal FILL As Boolean = False, Optional ByVal Grad As Boolean = False, Optional ByVal shadowAlpha As Integer = 50) As Object
 
         Dim gp As System.Drawing.Drawing2D.GraphicsPath = New System.Drawing.Drawing2D.GraphicsPath()
         ' The pen passed in is replaced. Each ring's colour comes only from DropShadowColor and
-        ' the SHAWDOW alpha.
-        p = New Pen(Color.FromArgb(SHAWDOW, _dropshadowcolor))
+        ' shadowAlpha.
+        p = New Pen(Color.FromArgb(shadowAlpha, _dropshadowcolor))
         If radius = 0 Then
             g.DrawRectangle(p, x, y, width, height)
             gp.AddRectangle(New Rectangle(x, y, width, height))
@@ -556,7 +556,7 @@ Public Class ColorPanel
         End If
         If Grad = True Then
             Dim R As New RectangleF(0, 0, Math.Max(width, 1), height + _GradientStrength)
-            Dim LGBRUSH As New Drawing2D.LinearGradientBrush(R, Color.FromArgb(SHAWDOW, _dropshadowcolor), Color.FromArgb(SHAWDOW, _dropshadowcolor), Drawing2D.LinearGradientMode.Vertical)
+            Dim LGBRUSH As New Drawing2D.LinearGradientBrush(R, Color.FromArgb(shadowAlpha, _dropshadowcolor), Color.FromArgb(shadowAlpha, _dropshadowcolor), Drawing2D.LinearGradientMode.Vertical)
             g.FillPath(LGBRUSH, gp)
             LGBRUSH.Dispose()
         End If
@@ -568,7 +568,7 @@ Public Class ColorPanel
     Private Function emboser(ByVal g As Graphics, ByVal p As Pen, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal radius As Integer, Optional ByVal FILL As Boolean = False, Optional ByVal Grad As Boolean = False) As Object
         Dim gp As System.Drawing.Drawing2D.GraphicsPath = New System.Drawing.Drawing2D.GraphicsPath()
         ' CInt rounds half to even, so radius 5 gives an inset of 2, not 3.
-        Dim cRAD As Integer = CInt(radius / 2)
+        Dim halfRadius As Integer = CInt(radius / 2)
         If radius = 0 Then
             Select Case _EmboseType
                 Case EmboseTypes.All
@@ -576,9 +576,9 @@ Public Class ColorPanel
                     gp.AddRectangle(New Rectangle(x, y, width, height))
                     gp.CloseFigure()
                 Case EmboseTypes.Top
-                    g.DrawLine(p, New Point(_Pads + cRAD + 1, _Pads + 1), New Point(Me.Width - _Pads - cRAD - 2, _Pads + 1))
+                    g.DrawLine(p, New Point(_Pads + halfRadius + 1, _Pads + 1), New Point(Me.Width - _Pads - halfRadius - 2, _Pads + 1))
                 Case EmboseTypes.Bottom
-                    g.DrawLine(p, New Point(_Pads + cRAD + 1, height + _Pads + 1), New Point(Me.Width - _Pads - cRAD - 2, height + _Pads + 1))
+                    g.DrawLine(p, New Point(_Pads + halfRadius + 1, height + _Pads + 1), New Point(Me.Width - _Pads - halfRadius - 2, height + _Pads + 1))
             End Select
         Else
             Select Case _EmboseType
@@ -595,12 +595,12 @@ Public Class ColorPanel
                 Case EmboseTypes.Top
                     ' The top highlight is one line one pixel below the top edge, inset by half
                     ' the radius so it starts after the corner curve.
-                    g.DrawLine(p, New Point(_Pads + cRAD, _Pads + 1), New Point(Me.Width - _Pads - cRAD - 1, _Pads + 1))
+                    g.DrawLine(p, New Point(_Pads + halfRadius, _Pads + 1), New Point(Me.Width - _Pads - halfRadius - 1, _Pads + 1))
                 Case EmboseTypes.Bottom
                     ' The height passed in is already reduced, so this lands one pixel above the
                     ' box bottom. Example: Height 136 gives height 123 and y=129, against a box
                     ' bottom of 130.
-                    g.DrawLine(p, New Point(_Pads + cRAD, height + _Pads + 1), New Point(Me.Width - _Pads - cRAD - 1, height + _Pads + 1))
+                    g.DrawLine(p, New Point(_Pads + halfRadius, height + _Pads + 1), New Point(Me.Width - _Pads - halfRadius - 1, height + _Pads + 1))
             End Select
             ' For Top and Bottom the path is empty, so only the line drawn above appears.
             g.DrawPath(p, gp)
