@@ -10,7 +10,7 @@ Public Class ColorButton
         BackColor = Color.Transparent
         BorderColor = Color.Black
         BorderGlowType = GlowTypes.GlowOnMouseEnter
-        Font = New Font("Verdana", 10, FontStyle.Bold, GraphicsUnit.Point, CType(0, Byte))
+        Font = New Font("Verdana", 10, FontStyle.Bold, GraphicsUnit.Point, 0)
         ForeColor = Color.WhiteSmoke
         GlowColor = Color.Black
         GradientEnable = True
@@ -360,11 +360,9 @@ Public Class ColorButton
                 End If
                 Dim glowBrush As New SolidBrush(_TextGlowColor)
                 If Toggled = True Then
-                    Dim squarepen As New Pen(New SolidBrush(Color.FromArgb(255, Color.Black)))
                     ' Toggle indicator: a 5x5 white dot, 10 to 15 px in from the right edge and 8
                     ' px from the top.
                     .FillEllipse(Brushes.White, Width - 15, 8, 5, 5)
-                    squarepen.Dispose()
                     If _TextGlowType = GlowTypes.GlowOnMouseEnter Then
                         DrawGlowText(_GlowText, e.Graphics, _ForeGroundbrush, glowBrush, 3)
                     End If
@@ -493,7 +491,7 @@ Public Class ColorButton
         ' until GlowText is set.
         Try : gr_path.AddString(iText, Font.FontFamily, Font.Style, Font.Size, tr, s) : Catch ex As Exception : End Try
 
-        For i As Integer = 1 To INTENSITY Step +1
+        For i As Integer = 1 To INTENSITY
             Dim glowPen As New Pen(Color.FromArgb(30, GlowBrush.Color), i)
             glowPen.LineJoin = Drawing2D.LineJoin.Round
             gr.DrawPath(glowPen, gr_path)

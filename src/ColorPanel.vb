@@ -408,7 +408,6 @@ Public Class ColorPanel
             End If
 
         End If
-        Dim c As Integer = CInt(_RoundRadius / 2)
         If _EmboseType <> EmboseTypes.None Then
 
             Dim emboserpen As New Pen(Color.FromArgb(_EmboseOpacity, _EmboseColor), 1)
